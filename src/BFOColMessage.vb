@@ -474,9 +474,9 @@ Public Class BFOColMessage
             Do While enumx.MoveNext
                 mObj = enumx.Value
                 If mObj.DataIOMethod = BNHEnumData.BNHDatabeseIOMethod.Sqlserver2000 Then
-                    mObj.Delete(True)
-                ElseIf mObj.DataIOMethod = BNHEnumData.BNHDatabeseIOMethod.MSaccess Then
                     mObj.Delete()
+                ElseIf mObj.DataIOMethod = BNHEnumData.BNHDatabeseIOMethod.MSaccess Then
+                    mObj.Delete(True)
                 End If
             Loop
             RemoveAll()
@@ -497,9 +497,9 @@ Public Class BFOColMessage
             Do While enumx.MoveNext
                 mObj = enumx.Value
                 If mObj.DataIOMethod = BNHEnumData.BNHDatabeseIOMethod.Sqlserver2000 Then
-                    mObj.Save(True)
-                ElseIf mObj.DataIOMethod = BNHEnumData.BNHDatabeseIOMethod.MSaccess Then
                     mObj.Save()
+                ElseIf mObj.DataIOMethod = BNHEnumData.BNHDatabeseIOMethod.MSaccess Then
+                    mObj.Save(True)
                 End If
             Loop
             Save = True
@@ -637,7 +637,7 @@ Public Class BFOColMessage
     Public Overrides Function Delete(ByRef IsAccess As Boolean) As Boolean
         Try
             Dim mObj As BFOMessage
-            For Each mObj In Me
+            For Each mObj In New ArrayList(mCol.Values)
                 mObj.Delete(IsAccess)
                 Remove(mObj)
             Next

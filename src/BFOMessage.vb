@@ -229,6 +229,27 @@ Public Class BFOMessage
             mvarFlagType = Value
         End Set
     End Property
+    Protected Friend Function SetControlToObject(ByRef mForm As Object) As Boolean
+        Try
+            txtParrent = mForm.txtParrent
+            txtNgayThang = mForm.txtNgayThang
+            txtInHouse = mForm.txtInHouse
+            txtMessageFrom = mForm.txtMessageFrom
+            txtMessageSubject = mForm.txtMessageSubject
+            txtMessage = mForm.txtMessage
+            txtComment = mForm.txtComment
+            txtStatus = mForm.txtStatus
+            txtFlagType = mForm.txtFlagType
+            cmdOK = mForm.cmdOK
+            cmdCancel = mForm.cmdCancel
+            cmdNone = mForm.cmdNone
+            cmdPrint = mForm.cmdPrint
+            Return True
+        Catch ex As Exception
+            MessageBox.Show(ex.Message.ToString, Me.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
+        End Try
+    End Function
     Protected Friend Function ResetControls(ByRef mForm As Object) As Boolean
         Try
             With Me
@@ -614,7 +635,7 @@ Public Class BFOMessage
     Public Function Copy(Optional ByVal IsAccess As Boolean = False, Optional ByVal IsSave As Boolean = False) As BFOMessage
         Try
             Copy = New BFOMessage
-            Copy = Me
+            Copy = CType(Me.MemberwiseClone(), BFOMessage)
             ' ID is set to 0 so the Save below takes the insert path and gets a new key.
             Copy.ID = 0
             If IsSave Then
