@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Closes every message box that the code under test shows on this thread, and keeps its
 ''' caption and text, so an error path never waits for a click.
