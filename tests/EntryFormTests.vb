@@ -31,6 +31,7 @@ Public Class KeyBox
 End Class
 
 Public Class EntryFormTests
+    Inherits CatchingTest
     ''' <summary>
     ''' Runs the key, focus and OK checks one step a timer tick inside the form's own modal loop,
     ''' where Mono handles a Tab key as it does for a user.
@@ -78,7 +79,7 @@ Public Class EntryFormTests
 
     <Fact>
     Public Sub MessageBindsToTheCallersForm()
-        Using f As New EntryForm, boxes As New MessageBoxCatcher
+        Using f As New EntryForm
             Dim m As New BFOMessage With {.Title = "Messages"}
             Assert.True(m.SetControlToObject(f))
             f.txtMessage.Text = "old"
@@ -87,7 +88,6 @@ Public Class EntryFormTests
             Assert.Equal("0", f.txtInHouse.Text)
             Assert.Equal("", f.txtMessage.Text)
             CheckHandlers(f, f.txtStatus, f.txtFlagType)
-            Assert.Empty(boxes.Texts)
         End Using
     End Sub
 

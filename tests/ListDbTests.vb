@@ -1,5 +1,6 @@
 <Collection("SQL Server")>
 Public Class ListDbTests
+    Inherits CatchingTest
     Private ReadOnly db As SqlServerFixture
 
     Public Sub New(ByVal fixture As SqlServerFixture)
@@ -117,14 +118,15 @@ Public Class ListDbTests
 
     <Fact>
     Public Sub FailuresAreShownCaptionedWithTitle()
-        Using boxes As New MessageBoxCatcher, closed As New SqlConnection(db.Connection.ConnectionString)
+        Using closed As New SqlConnection(db.Connection.ConnectionString)
             Dim m As New BFOMessage With {.DBWork = closed, .Title = "Messages", .ID = 1}
             Assert.False(m.Load())
             Dim missing As New BFOColTracerMessage("NOPE") With {.DBWork = db.Connection, .Title = "Tracers"}
             Assert.False(missing.LoadAll())
-            Assert.Equal({"Messages", "Tracers"}, boxes.Captions)
-            Assert.Contains("open", boxes.Texts(0))
-            Assert.StartsWith("Could not find stored procedure 'NOPE_Load_All'.", boxes.Texts(1))
+            Assert.Equal({"Messages", "Tracers"}, Boxes.Captions)
+            Assert.Contains("open", Boxes.Texts(0))
+            Assert.StartsWith("Could not find stored procedure 'NOPE_Load_All'.", Boxes.Texts(1))
+            Boxes.Texts.Clear()
         End Using
     End Sub
 End Class

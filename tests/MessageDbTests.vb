@@ -1,5 +1,6 @@
 <Collection("SQL Server")>
 Public Class MessageDbTests
+    Inherits CatchingTest
     Private ReadOnly db As SqlServerFixture
 
     Public Sub New(ByVal fixture As SqlServerFixture)

@@ -1,4 +1,5 @@
 Public Class ShowTests
+    Inherits CatchingTest
     Private Shared Function NewView(ByVal columns As Integer) As ListView
         Dim lv As New ListView
         For i As Integer = 1 To columns

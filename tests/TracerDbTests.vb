@@ -1,5 +1,6 @@
 <Collection("SQL Server")>
 Public Class TracerDbTests
+    Inherits CatchingTest
     Private ReadOnly db As SqlServerFixture
 
     Public Sub New(ByVal fixture As SqlServerFixture)
