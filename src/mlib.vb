@@ -1,7 +1,7 @@
 Module mLib
     Public Const ADD_NEW_ITEM As String = "BNH_ADDNEW"
-    Public Const FORMAT_DATE As String = "mm/dd/yyyy"
-    Public Const FORMAT_DATE_TIME As String = "ddMMMyyyy hh:mm"
+    Public Const FORMAT_DATE As String = "MM/dd/yyyy"
+    Public Const FORMAT_DATE_TIME As String = "ddMMMyyyy HH:mm"
     ''' <summary>
     ''' Shows at most two decimals with trailing zeros dropped, so 3.456 becomes 3.46.
     ''' </summary>
