@@ -38,10 +38,9 @@ Public Class BFOColMessage
     End Property
     Public Sub Add(ByRef mObj As BFOMessage)
         Try
-            ' The key is the current count, so items loaded into an empty collection get keys 0,
-            ' 1, 2 in arrival order. If that key already exists, SortedList.Add throws, and the
-            ' message is shown without adding the item.
-            mCol.Add(mCol.Count, mObj)
+            ' The key follows the last key, so items loaded into an empty collection get keys 0,
+            ' 1, 2 in arrival order, and a key freed by Remove is not handed out again.
+            mCol.Add(If(mCol.Count = 0, 0, mCol.GetKey(mCol.Count - 1) + 1), mObj)
         Catch ex As Exception
             MessageBox.Show(ex.Message.ToString, Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -80,12 +79,12 @@ Public Class BFOColMessage
             If Not ReportFileName Is Nothing Then
                 mObj.ReportFileName = ReportFileName
             End If
-            ' A DBNull column falls back to 0 for numeric fields and "" for text fields. NgayNhan
-            ' falls back to #1/1/1900#, so code reading it compares against that value, not
+            ' A DBNull column falls back to 0 for numeric fields and "" for text fields. Dates
+            ' fall back to #1/1/1900#, so code reading them compares against that value, not
             ' Nothing.
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parrent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), 0)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), #1/1/1900#)
             mObj.InHouse = IIf(Not IsDBNull(mRow(3)), mRow(3), 0)
             mObj.MessageFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), "")
             mObj.MessageSubject = IIf(Not IsDBNull(mRow(5)), mRow(5), "")
@@ -116,7 +115,7 @@ Public Class BFOColMessage
             End If
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parrent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), 0)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), #1/1/1900#)
             mObj.InHouse = IIf(Not IsDBNull(mRow(3)), mRow(3), 0)
             mObj.MessageFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), "")
             mObj.MessageSubject = IIf(Not IsDBNull(mRow(5)), mRow(5), "")
@@ -170,9 +169,9 @@ Public Class BFOColMessage
             ' connection free for other work.
             Reader.Close()
             ' Loaders append to whatever the collection already holds, and new keys continue from
-            ' the current count. Call RemoveAll first to get only this query's rows.
+            ' the last key. Call RemoveAll first to get only this query's rows.
             For Each Value In listobj
-                GetObject(mObj, Value)
+                If Not GetObject(mObj, Value) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -205,7 +204,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value, True)
+                If Not GetObject(mObj, Value, True) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -242,7 +241,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value)
+                If Not GetObject(mObj, Value) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -276,7 +275,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value)
+                If Not GetObject(mObj, Value) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -310,7 +309,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value)
+                If Not GetObject(mObj, Value) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -344,7 +343,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value)
+                If Not GetObject(mObj, Value) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -378,7 +377,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value)
+                If Not GetObject(mObj, Value) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -416,7 +415,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value, True)
+                If Not GetObject(mObj, Value, True) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -452,7 +451,7 @@ Public Class BFOColMessage
             Loop
             Reader.Close()
             For Each Value In listobj
-                GetObject(mObj, Value, True)
+                If Not GetObject(mObj, Value, True) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -594,6 +593,7 @@ Public Class BFOColMessage
             mObj.ShowToListView(Lv)
             mObj = Nothing
         Next
+        ShowToListView = True
     End Function
     ''' <summary>
     ''' The combo holds the BFOMessage objects themselves, so the displayed text is whatever their
@@ -632,14 +632,14 @@ Public Class BFOColMessage
         End Try
     End Function
     ''' <summary>
-    ''' The same IsAccess flag goes to every item, and each item is then removed by its ID key.
+    ''' The same IsAccess flag goes to every item, and each item is then removed from the list.
     ''' </summary>
     Public Overrides Function Delete(ByRef IsAccess As Boolean) As Boolean
         Try
             Dim mObj As BFOMessage
             For Each mObj In New ArrayList(mCol.Values)
                 mObj.Delete(IsAccess)
-                Remove(mObj)
+                mCol.RemoveAt(mCol.IndexOfValue(mObj))
             Next
             Delete = True
         Catch ex As Exception

@@ -70,11 +70,10 @@ Public Class BFOColTracerMessage
     Public Sub Add(ByRef mObj As BFOTracerMessage)
         '-----------------------------------------
         Try
-            ' The key is the current Count, so it matches the position only while nothing has
-            ' been removed. With keys 0, 1 and 2, removing key 1 leaves Count at 2, which is
-            ' still a key; SortedList rejects the duplicate, the error box shows, and the
-            ' object is not added.
-            mCol.Add(mCol.Count, mObj)
+            ' The key follows the last key, so it matches the position only while nothing has
+            ' been removed. With keys 0, 1 and 2, removing key 1 and adding again gives key 3,
+            ' so a key freed by Remove is not handed out again.
+            mCol.Add(If(mCol.Count = 0, 0, mCol.GetKey(mCol.Count - 1) + 1), mObj)
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message.ToString, Title, _
                 MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -128,11 +127,11 @@ Public Class BFOColTracerMessage
 
             ' Columns are read by position, so each _Load procedure must return at least 23
             ' columns in this order. A shorter row throws, is reported, and the function
-            ' returns False. A NULL column is passed on as 0 or "" as written on each line.
+            ' returns False. A NULL column is passed on as 0, "" or #1/1/1900# as written on each line.
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
             mObj.ParentMe = IIf(Not IsDBNull(mRow(2)), mRow(2), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), 0)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), #1/1/1900#)
             mObj.IDFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), 0)
             mObj.IDTo = IIf(Not IsDBNull(mRow(5)), mRow(5), 0)
             mObj.InHouse = IIf(Not IsDBNull(mRow(6)), mRow(6), 0)
@@ -143,11 +142,11 @@ Public Class BFOColTracerMessage
             mObj.Comment = IIf(Not IsDBNull(mRow(11)), mRow(11), "")
             mObj.Status = IIf(Not IsDBNull(mRow(12)), mRow(12), 0)
             mObj.FlagType = IIf(Not IsDBNull(mRow(13)), mRow(13), 0)
-            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), 0)
-            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), 0)
+            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), #1/1/1900#)
+            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), #1/1/1900#)
             mObj.Department = IIf(Not IsDBNull(mRow(16)), mRow(16), "")
             mObj.NguoiGui = IIf(Not IsDBNull(mRow(17)), mRow(17), "")
-            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), 0)
+            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), #1/1/1900#)
             mObj.NguoiNhan = IIf(Not IsDBNull(mRow(19)), mRow(19), "")
             mObj.GuestName = IIf(Not IsDBNull(mRow(20)), mRow(20), "")
             mObj.FistName = IIf(Not IsDBNull(mRow(21)), mRow(21), "")
@@ -176,7 +175,7 @@ Public Class BFOColTracerMessage
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
             mObj.ParentMe = IIf(Not IsDBNull(mRow(2)), mRow(2), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), 0)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), #1/1/1900#)
             mObj.IDFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), 0)
             mObj.IDTo = IIf(Not IsDBNull(mRow(5)), mRow(5), 0)
             mObj.InHouse = IIf(Not IsDBNull(mRow(6)), mRow(6), 0)
@@ -187,11 +186,11 @@ Public Class BFOColTracerMessage
             mObj.Comment = IIf(Not IsDBNull(mRow(11)), mRow(11), "")
             mObj.Status = IIf(Not IsDBNull(mRow(12)), mRow(12), 0)
             mObj.FlagType = IIf(Not IsDBNull(mRow(13)), mRow(13), 0)
-            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), 0)
-            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), 0)
+            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), #1/1/1900#)
+            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), #1/1/1900#)
             mObj.Department = IIf(Not IsDBNull(mRow(16)), mRow(16), "")
             mObj.NguoiGui = IIf(Not IsDBNull(mRow(17)), mRow(17), "")
-            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), 0)
+            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), #1/1/1900#)
             mObj.NguoiNhan = IIf(Not IsDBNull(mRow(19)), mRow(19), "")
             mObj.GuestName = IIf(Not IsDBNull(mRow(20)), mRow(20), "")
             mObj.FistName = IIf(Not IsDBNull(mRow(21)), mRow(21), "")
@@ -242,10 +241,10 @@ Public Class BFOColTracerMessage
             ' closing it frees the connection for other commands.
             dtR.Close()
             ' Objects are appended after any already held, with keys continuing from the
-            ' current Count. Call RemoveAll first to replace the contents instead of extending
+            ' last key. Call RemoveAll first to replace the contents instead of extending
             ' them.
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -284,7 +283,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow, True)
+                If Not GetObject(mObj, dataRow, True) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -343,7 +342,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -385,7 +384,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow, True)
+                If Not GetObject(mObj, dataRow, True) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -427,7 +426,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -470,7 +469,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow, True)
+                If Not GetObject(mObj, dataRow, True) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -639,6 +638,7 @@ Public Class BFOColTracerMessage
             mObj.ShowToListView(Lv)
             mObj = Nothing
         Next
+        Return True
     End Function
 
     Public Function ShowToComboBox(ByRef cbShow As ComboBox) As Boolean
@@ -687,13 +687,13 @@ Public Class BFOColTracerMessage
         '-------------------------------------
         Dim mObj As BFOTracerMessage
         Try
-            ' Values is copied first because Remove changes mCol inside the loop, and
+            ' Values is copied first because each object is removed from mCol inside the loop, and
             ' enumerating a SortedList while it changes throws InvalidOperationException.
             For Each mObj In New ArrayList(mCol.Values)
                 ' Each object is deleted before it is removed. An exception stops the loop,
                 ' and the object that failed and those after it stay in the collection.
                 mObj.Delete(IsAccess)
-                Me.Remove(mObj)
+                mCol.RemoveAt(mCol.IndexOfValue(mObj))
             Next
             Return True
         Catch ex As Exception
@@ -730,7 +730,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -769,7 +769,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -808,7 +808,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -850,7 +850,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -889,7 +889,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next
@@ -929,7 +929,7 @@ Public Class BFOColTracerMessage
             Loop
             dtR.Close()
             For Each dataRow In rows
-                GetObject(mObj, dataRow)
+                If Not GetObject(mObj, dataRow) Then Exit Function
                 Add(mObj)
                 mObj = Nothing
             Next

@@ -50,7 +50,7 @@ Public Class BFOMessage
     Private mvarID As Int32
     Private mvarParrent As Int32
     ''' <summary>
-    ''' 1/1/1900 is the "no date" value. GetObject also uses it for a null receive date.
+    ''' 1/1/1900 is the "no date" value. GetObject also uses it for a null date.
     ''' </summary>
     Private mvarNgayThang As Date = #1/1/1900#
     Private mvarInHouse As Int32
@@ -282,7 +282,7 @@ Public Class BFOMessage
                 ' exactly this order. A null becomes 0, "" or 1/1/1900.
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParrent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
-                mvarNgayThang = IIf(myReader.IsDBNull(2), 0, myReader.GetValue(2))
+                mvarNgayThang = IIf(myReader.IsDBNull(2), #1/1/1900#, myReader.GetValue(2))
                 mvarInHouse = IIf(myReader.IsDBNull(3), 0, myReader.GetValue(3))
                 mvarMessageFrom = IIf(myReader.IsDBNull(4), "", myReader.GetValue(4))
                 mvarMessageSubject = IIf(myReader.IsDBNull(5), "", myReader.GetValue(5))
@@ -302,6 +302,7 @@ Public Class BFOMessage
             myReader.Close()
             Return True
         Catch ex As Exception
+            myReader.Close()
             MessageBox.Show(ex.Message.ToString, Me.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Function
@@ -310,7 +311,7 @@ Public Class BFOMessage
             If myReader.Read Then
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParrent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
-                mvarNgayThang = IIf(myReader.IsDBNull(2), 0, myReader.GetValue(2))
+                mvarNgayThang = IIf(myReader.IsDBNull(2), #1/1/1900#, myReader.GetValue(2))
                 mvarInHouse = IIf(myReader.IsDBNull(3), 0, myReader.GetValue(3))
                 mvarMessageFrom = IIf(myReader.IsDBNull(4), "", myReader.GetValue(4))
                 mvarMessageSubject = IIf(myReader.IsDBNull(5), "", myReader.GetValue(5))
@@ -328,6 +329,7 @@ Public Class BFOMessage
             myReader.Close()
             Return True
         Catch ex As Exception
+            myReader.Close()
             MessageBox.Show(ex.Message.ToString, Me.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Function
@@ -343,7 +345,7 @@ Public Class BFOMessage
             myDC.Parameters.AddWithValue("@mvarID", mvarID)
             myDC.CommandType = CommandType.StoredProcedure
             myReader = myDC.ExecuteReader
-            GetObject(myReader)
+            If Not GetObject(myReader) Then Exit Function
             myReader = Nothing
             myDC = Nothing
             Return True
@@ -363,7 +365,7 @@ Public Class BFOMessage
             myDC.Parameters.AddWithValue("@mvarID", mvarID)
             myDC.CommandType = CommandType.StoredProcedure
             myReader = myDC.ExecuteReader
-            GetObject(myReader, True)
+            If Not GetObject(myReader, True) Then Exit Function
             myReader = Nothing
             myDC = Nothing
             Return True
@@ -743,7 +745,6 @@ Public Class BFOMessage
     Public Function UpdateStatus(ByVal nTrangThai As TypeStatusMessage) As Boolean
         Dim myDC As New SqlCommand
 
-        mvarStatus = nTrangThai
         myDC.Parameters.AddWithValue("@mvarID", mvarID)
         myDC.Parameters.AddWithValue("@mvarStatus", nTrangThai)
         myDC.CommandText = "DATA_FOMessage_UpdateStatus"

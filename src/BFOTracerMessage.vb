@@ -275,7 +275,7 @@ Public Class BFOTracerMessage
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
                 mvarParentMe = IIf(myReader.IsDBNull(2), 0, myReader.GetValue(2))
-                mvarNgayThang = IIf(myReader.IsDBNull(3), 0, myReader.GetValue(3))
+                mvarNgayThang = IIf(myReader.IsDBNull(3), #1/1/1900#, myReader.GetValue(3))
                 mvarIDFrom = IIf(myReader.IsDBNull(4), 0, myReader.GetValue(4))
                 mvarIDTo = IIf(myReader.IsDBNull(5), 0, myReader.GetValue(5))
                 mvarInHouse = IIf(myReader.IsDBNull(6), 0, myReader.GetValue(6))
@@ -286,11 +286,11 @@ Public Class BFOTracerMessage
                 mvarComment = IIf(myReader.IsDBNull(11), "", myReader.GetValue(11))
                 mvarStatus = IIf(myReader.IsDBNull(12), 0, myReader.GetValue(12))
                 mvarFlagType = IIf(myReader.IsDBNull(13), 0, myReader.GetValue(13))
-                mvarDateFrom = IIf(myReader.IsDBNull(14), 0, myReader.GetValue(14))
-                mvarDateTo = IIf(myReader.IsDBNull(15), 0, myReader.GetValue(15))
+                mvarDateFrom = IIf(myReader.IsDBNull(14), #1/1/1900#, myReader.GetValue(14))
+                mvarDateTo = IIf(myReader.IsDBNull(15), #1/1/1900#, myReader.GetValue(15))
                 mvarDepartment = IIf(myReader.IsDBNull(16), "", myReader.GetValue(16))
                 mvarNguoiGui = IIf(myReader.IsDBNull(17), "", myReader.GetValue(17))
-                mvarNgayNhan = IIf(myReader.IsDBNull(18), 0, myReader.GetValue(18))
+                mvarNgayNhan = IIf(myReader.IsDBNull(18), #1/1/1900#, myReader.GetValue(18))
                 mvarNguoiNhan = IIf(myReader.IsDBNull(19), "", myReader.GetValue(19))
                 mvarGuestName = IIf(myReader.IsDBNull(20), "", myReader.GetValue(20))
                 mvarFistName = IIf(myReader.IsDBNull(21), "", myReader.GetValue(21))
@@ -300,6 +300,7 @@ Public Class BFOTracerMessage
             myReader.Close()
             GetObject = True
         Catch e As Exception
+            myReader.Close()
             MessageBox.Show(e.Message.ToString, Me.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Function
@@ -315,7 +316,7 @@ Public Class BFOTracerMessage
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
                 mvarParentMe = IIf(myReader.IsDBNull(2), 0, myReader.GetValue(2))
-                mvarNgayThang = IIf(myReader.IsDBNull(3), 0, myReader.GetValue(3))
+                mvarNgayThang = IIf(myReader.IsDBNull(3), #1/1/1900#, myReader.GetValue(3))
                 mvarIDFrom = IIf(myReader.IsDBNull(4), 0, myReader.GetValue(4))
                 mvarIDTo = IIf(myReader.IsDBNull(5), 0, myReader.GetValue(5))
                 mvarInHouse = IIf(myReader.IsDBNull(6), 0, myReader.GetValue(6))
@@ -326,11 +327,11 @@ Public Class BFOTracerMessage
                 mvarComment = IIf(myReader.IsDBNull(11), "", myReader.GetValue(11))
                 mvarStatus = IIf(myReader.IsDBNull(12), 0, myReader.GetValue(12))
                 mvarFlagType = IIf(myReader.IsDBNull(13), 0, myReader.GetValue(13))
-                mvarDateFrom = IIf(myReader.IsDBNull(14), 0, myReader.GetValue(14))
-                mvarDateTo = IIf(myReader.IsDBNull(15), 0, myReader.GetValue(15))
+                mvarDateFrom = IIf(myReader.IsDBNull(14), #1/1/1900#, myReader.GetValue(14))
+                mvarDateTo = IIf(myReader.IsDBNull(15), #1/1/1900#, myReader.GetValue(15))
                 mvarDepartment = IIf(myReader.IsDBNull(16), "", myReader.GetValue(16))
                 mvarNguoiGui = IIf(myReader.IsDBNull(17), "", myReader.GetValue(17))
-                mvarNgayNhan = IIf(myReader.IsDBNull(18), 0, myReader.GetValue(18))
+                mvarNgayNhan = IIf(myReader.IsDBNull(18), #1/1/1900#, myReader.GetValue(18))
                 mvarNguoiNhan = IIf(myReader.IsDBNull(19), "", myReader.GetValue(19))
 
                 mvarGuestName = IIf(myReader.IsDBNull(20), "", myReader.GetValue(20))
@@ -340,6 +341,7 @@ Public Class BFOTracerMessage
             myReader.Close()
             GetObject = True
         Catch e As Exception
+            myReader.Close()
             MessageBox.Show(e.Message.ToString, Me.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Function
@@ -358,7 +360,7 @@ Public Class BFOTracerMessage
             oCmd.Parameters.AddWithValue("@mvarID", mvarID)
             oCmd.CommandType = CommandType.StoredProcedure
             myReader = oCmd.ExecuteReader()
-            GetObject(myReader)
+            If Not GetObject(myReader) Then Exit Function
             myReader = Nothing
             oCmd = Nothing
             Load = True
@@ -385,7 +387,7 @@ Public Class BFOTracerMessage
             oCmd.CommandType = CommandType.StoredProcedure
             myReader = oCmd.ExecuteReader()
 
-            Me.GetObject(myReader, True)
+            If Not Me.GetObject(myReader, True) Then Exit Function
             myReader = Nothing
             oCmd = Nothing
             Return True

@@ -8,6 +8,9 @@ Public Class ListTests
         col.Add(items(0))
         col.Add(items(1))
         Assert.Same(items(1), col.Item(1))
+        col.Remove(CObj(0))
+        col.Add(items(2))
+        Assert.Equal({items(1), items(2)}, DirectCast(col, IEnumerable).Cast(Of Object).ToArray())
         col.RemoveAll()
         Assert.Equal(0, col.Count)
 

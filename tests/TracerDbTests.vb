@@ -45,6 +45,21 @@ Public Class TracerDbTests
     End Sub
 
     <Fact>
+    Public Sub RowWithNullDatesLoads()
+        Using cmd As New SqlCommand("INSERT INTO DATA_FOTracerMessage (Parent, Message, Status) VALUES (@parent, @message, @status)", db.Connection)
+            cmd.Parameters.AddWithValue("@parent", 4)
+            cmd.Parameters.AddWithValue("@message", "Crib")
+            cmd.Parameters.AddWithValue("@status", BFOMessage.TypeStatusMessage.Unread)
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim all As New BFOColTracerMessage With {.DBWork = db.Connection, .Title = "Tracers"}
+        Assert.True(all.LoadAll())
+        Dim loaded = Reload(all(0).ID)
+        Assert.Equal({"Crib", "Unresolved"}, {loaded.Message, loaded.StatusShow})
+        Assert.Equal({#1/1/1900#, #1/1/1900#, #1/1/1900#}, {loaded.NgayThang, loaded.NgayNhan, all(0).NgayNhan})
+    End Sub
+
+    <Fact>
     Public Sub UpdateResolvedMarksItResolved()
         Dim t = NewTracer("Crib"), other = NewTracer("Taxi")
         t.Save()
