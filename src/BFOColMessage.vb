@@ -80,11 +80,11 @@ Public Class BFOColMessage
                 mObj.ReportFileName = ReportFileName
             End If
             ' A DBNull column falls back to 0 for numeric fields and "" for text fields. Dates
-            ' fall back to #1/1/1900#, so code reading them compares against that value, not
-            ' Nothing.
+            ' fall back to BNH_MIN_DATE (1/1/1900), so code reading them compares against that
+            ' value, not Nothing.
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parrent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), #1/1/1900#)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), BNH_MIN_DATE)
             mObj.InHouse = IIf(Not IsDBNull(mRow(3)), mRow(3), 0)
             mObj.MessageFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), "")
             mObj.MessageSubject = IIf(Not IsDBNull(mRow(5)), mRow(5), "")
@@ -93,7 +93,7 @@ Public Class BFOColMessage
             mObj.Status = IIf(Not IsDBNull(mRow(8)), mRow(8), 0)
             mObj.FlagType = IIf(Not IsDBNull(mRow(9)), mRow(9), 0)
             mObj.NguoiGui = IIf(Not IsDBNull(mRow(10)), mRow(10), "")
-            mObj.NgayNhan = IIf(Not IsDBNull(mRow(11)), mRow(11), #1/1/1900#)
+            mObj.NgayNhan = IIf(Not IsDBNull(mRow(11)), mRow(11), BNH_MIN_DATE)
             mObj.NguoiNhan = IIf(Not IsDBNull(mRow(12)), mRow(12), "")
             mObj.GuestName = IIf(Not IsDBNull(mRow(13)), mRow(13), "")
             mObj.FistName = IIf(Not IsDBNull(mRow(14)), mRow(14), "")
@@ -115,7 +115,7 @@ Public Class BFOColMessage
             End If
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parrent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), #1/1/1900#)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(2)), mRow(2), BNH_MIN_DATE)
             mObj.InHouse = IIf(Not IsDBNull(mRow(3)), mRow(3), 0)
             mObj.MessageFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), "")
             mObj.MessageSubject = IIf(Not IsDBNull(mRow(5)), mRow(5), "")
@@ -124,7 +124,7 @@ Public Class BFOColMessage
             mObj.Status = IIf(Not IsDBNull(mRow(8)), mRow(8), 0)
             mObj.FlagType = IIf(Not IsDBNull(mRow(9)), mRow(9), 0)
             mObj.NguoiGui = IIf(Not IsDBNull(mRow(10)), mRow(10), "")
-            mObj.NgayNhan = IIf(Not IsDBNull(mRow(11)), mRow(11), #1/1/1900#)
+            mObj.NgayNhan = IIf(Not IsDBNull(mRow(11)), mRow(11), BNH_MIN_DATE)
             mObj.NguoiNhan = IIf(Not IsDBNull(mRow(12)), mRow(12), "")
             mObj.GuestName = IIf(Not IsDBNull(mRow(13)), mRow(13), "")
             mObj.FistName = IIf(Not IsDBNull(mRow(14)), mRow(14), "")
@@ -580,7 +580,7 @@ Public Class BFOColMessage
             LvItem.Text = "Add New..."
             ' The tag marks this row so callers can tell it apart from rows that hold a
             ' BFOMessage.
-            LvItem.Tag = "BNH_ADDNEW"
+            LvItem.Tag = ADD_NEW_ITEM
             Lv.Items.Add(LvItem)
             For i = 1 To Lv.Columns.Count
                 LvItem.SubItems.Add("")

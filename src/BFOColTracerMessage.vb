@@ -127,11 +127,11 @@ Public Class BFOColTracerMessage
 
             ' Columns are read by position, so each _Load procedure must return at least 23
             ' columns in this order. A shorter row throws, is reported, and the function
-            ' returns False. A NULL column is passed on as 0, "" or #1/1/1900# as written on each line.
+            ' returns False. A NULL column is passed on as 0, "" or BNH_MIN_DATE as written on each line.
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
             mObj.ParentMe = IIf(Not IsDBNull(mRow(2)), mRow(2), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), #1/1/1900#)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), BNH_MIN_DATE)
             mObj.IDFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), 0)
             mObj.IDTo = IIf(Not IsDBNull(mRow(5)), mRow(5), 0)
             mObj.InHouse = IIf(Not IsDBNull(mRow(6)), mRow(6), 0)
@@ -142,11 +142,11 @@ Public Class BFOColTracerMessage
             mObj.Comment = IIf(Not IsDBNull(mRow(11)), mRow(11), "")
             mObj.Status = IIf(Not IsDBNull(mRow(12)), mRow(12), 0)
             mObj.FlagType = IIf(Not IsDBNull(mRow(13)), mRow(13), 0)
-            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), #1/1/1900#)
-            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), #1/1/1900#)
+            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), BNH_MIN_DATE)
+            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), BNH_MIN_DATE)
             mObj.Department = IIf(Not IsDBNull(mRow(16)), mRow(16), "")
             mObj.NguoiGui = IIf(Not IsDBNull(mRow(17)), mRow(17), "")
-            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), #1/1/1900#)
+            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), BNH_MIN_DATE)
             mObj.NguoiNhan = IIf(Not IsDBNull(mRow(19)), mRow(19), "")
             mObj.GuestName = IIf(Not IsDBNull(mRow(20)), mRow(20), "")
             mObj.FistName = IIf(Not IsDBNull(mRow(21)), mRow(21), "")
@@ -175,7 +175,7 @@ Public Class BFOColTracerMessage
             mObj.ID = IIf(Not IsDBNull(mRow(0)), mRow(0), 0)
             mObj.Parent = IIf(Not IsDBNull(mRow(1)), mRow(1), 0)
             mObj.ParentMe = IIf(Not IsDBNull(mRow(2)), mRow(2), 0)
-            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), #1/1/1900#)
+            mObj.NgayThang = IIf(Not IsDBNull(mRow(3)), mRow(3), BNH_MIN_DATE)
             mObj.IDFrom = IIf(Not IsDBNull(mRow(4)), mRow(4), 0)
             mObj.IDTo = IIf(Not IsDBNull(mRow(5)), mRow(5), 0)
             mObj.InHouse = IIf(Not IsDBNull(mRow(6)), mRow(6), 0)
@@ -186,11 +186,11 @@ Public Class BFOColTracerMessage
             mObj.Comment = IIf(Not IsDBNull(mRow(11)), mRow(11), "")
             mObj.Status = IIf(Not IsDBNull(mRow(12)), mRow(12), 0)
             mObj.FlagType = IIf(Not IsDBNull(mRow(13)), mRow(13), 0)
-            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), #1/1/1900#)
-            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), #1/1/1900#)
+            mObj.DateFrom = IIf(Not IsDBNull(mRow(14)), mRow(14), BNH_MIN_DATE)
+            mObj.DateTo = IIf(Not IsDBNull(mRow(15)), mRow(15), BNH_MIN_DATE)
             mObj.Department = IIf(Not IsDBNull(mRow(16)), mRow(16), "")
             mObj.NguoiGui = IIf(Not IsDBNull(mRow(17)), mRow(17), "")
-            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), #1/1/1900#)
+            mObj.NgayNhan = IIf(Not IsDBNull(mRow(18)), mRow(18), BNH_MIN_DATE)
             mObj.NguoiNhan = IIf(Not IsDBNull(mRow(19)), mRow(19), "")
             mObj.GuestName = IIf(Not IsDBNull(mRow(20)), mRow(20), "")
             mObj.FistName = IIf(Not IsDBNull(mRow(21)), mRow(21), "")
@@ -625,7 +625,7 @@ Public Class BFOColTracerMessage
             mvarItem = New Windows.Forms.ListViewItem
             mvarItem.Text = "Add New..."
             ' The tag tells the placeholder row apart from data rows.
-            mvarItem.Tag = "BNH_ADDNEW"
+            mvarItem.Tag = ADD_NEW_ITEM
             Lv.Items.Add(mvarItem)
             'Now add the subitems
             For j = 1 To Lv.Columns.Count

@@ -52,7 +52,7 @@ Public Class BFOMessage
     ''' <summary>
     ''' 1/1/1900 is the "no date" value. GetObject also uses it for a null date.
     ''' </summary>
-    Private mvarNgayThang As Date = #1/1/1900#
+    Private mvarNgayThang As Date = BNH_MIN_DATE
     Private mvarInHouse As Int32
     Private mvarMessageFrom As String = ""
     Private mvarMessageSubject As String = ""
@@ -61,7 +61,7 @@ Public Class BFOMessage
     Private mvarStatus As TypeStatusMessage
     Private mvarFlagType As Int32
     Private mvarNguoiGui As String = ""
-    Private mvarNgayNhan As Date = #1/1/1900#
+    Private mvarNgayNhan As Date = BNH_MIN_DATE
     Private mvarNguoiNhan As String = ""
     Private mvarGuestName As String
     Private mvarRoomNo As String
@@ -282,7 +282,7 @@ Public Class BFOMessage
                 ' exactly this order. A null becomes 0, "" or 1/1/1900.
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParrent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
-                mvarNgayThang = IIf(myReader.IsDBNull(2), #1/1/1900#, myReader.GetValue(2))
+                mvarNgayThang = IIf(myReader.IsDBNull(2), BNH_MIN_DATE, myReader.GetValue(2))
                 mvarInHouse = IIf(myReader.IsDBNull(3), 0, myReader.GetValue(3))
                 mvarMessageFrom = IIf(myReader.IsDBNull(4), "", myReader.GetValue(4))
                 mvarMessageSubject = IIf(myReader.IsDBNull(5), "", myReader.GetValue(5))
@@ -291,7 +291,7 @@ Public Class BFOMessage
                 mvarStatus = IIf(myReader.IsDBNull(8), 0, myReader.GetValue(8))
                 mvarFlagType = IIf(myReader.IsDBNull(9), 0, myReader.GetValue(9))
                 mvarNguoiGui = IIf(myReader.IsDBNull(10), "", myReader.GetValue(10))
-                mvarNgayNhan = IIf(myReader.IsDBNull(11), #1/1/1900#, myReader.GetValue(11))
+                mvarNgayNhan = IIf(myReader.IsDBNull(11), BNH_MIN_DATE, myReader.GetValue(11))
                 mvarNguoiNhan = IIf(myReader.IsDBNull(12), "", myReader.GetValue(12))
                 ' Columns 13 to 15 are only read, never saved. Save sends no guest name, first
                 ' name or room.
@@ -311,7 +311,7 @@ Public Class BFOMessage
             If myReader.Read Then
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParrent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
-                mvarNgayThang = IIf(myReader.IsDBNull(2), #1/1/1900#, myReader.GetValue(2))
+                mvarNgayThang = IIf(myReader.IsDBNull(2), BNH_MIN_DATE, myReader.GetValue(2))
                 mvarInHouse = IIf(myReader.IsDBNull(3), 0, myReader.GetValue(3))
                 mvarMessageFrom = IIf(myReader.IsDBNull(4), "", myReader.GetValue(4))
                 mvarMessageSubject = IIf(myReader.IsDBNull(5), "", myReader.GetValue(5))
@@ -320,7 +320,7 @@ Public Class BFOMessage
                 mvarStatus = IIf(myReader.IsDBNull(8), 0, myReader.GetValue(8))
                 mvarFlagType = IIf(myReader.IsDBNull(9), 0, myReader.GetValue(9))
                 mvarNguoiGui = IIf(myReader.IsDBNull(10), "", myReader.GetValue(10))
-                mvarNgayNhan = IIf(myReader.IsDBNull(11), #1/1/1900#, myReader.GetValue(11))
+                mvarNgayNhan = IIf(myReader.IsDBNull(11), BNH_MIN_DATE, myReader.GetValue(11))
                 mvarNguoiNhan = IIf(myReader.IsDBNull(12), "", myReader.GetValue(12))
                 mvarGuestName = IIf(myReader.IsDBNull(13), "", myReader.GetValue(13))
                 mvarFistName = IIf(myReader.IsDBNull(14), "", myReader.GetValue(14))

@@ -58,7 +58,7 @@ Public Class BFOTracerMessage
     ''' <summary>
     ''' 1/1/1900 is the "no date" value; ShowObject treats it as unset.
     ''' </summary>
-    Private mvarNgayThang As Date = #1/1/1900# 'local copy
+    Private mvarNgayThang As Date = BNH_MIN_DATE 'local copy
     Private mvarIDFrom As Integer 'local copy
     Private mvarIDTo As Integer 'local copy
     Private mvarInHouse As Integer 'local copy
@@ -69,11 +69,11 @@ Public Class BFOTracerMessage
     Private mvarComment As String = "" 'local copy
     Private mvarStatus As BFOMessage.TypeStatusMessage 'local copy
     Private mvarFlagType As BFOTracerMessage.TypeTracer 'local copy
-    Private mvarDateFrom As Date = #1/1/1900# 'local copy
-    Private mvarDateTo As Date = #1/1/1900# 'local copy
+    Private mvarDateFrom As Date = BNH_MIN_DATE 'local copy
+    Private mvarDateTo As Date = BNH_MIN_DATE 'local copy
     Private mvarDepartment As String = "" 'local copy
     Private mvarNguoiGui As String = "" 'local copy
-    Private mvarNgayNhan As Date = #1/1/1900# 'local copy
+    Private mvarNgayNhan As Date = BNH_MIN_DATE 'local copy
     Private mvarNguoiNhan As String = "" 'local copy
 #End Region
 #Region "Enumeration"
@@ -243,7 +243,7 @@ Public Class BFOTracerMessage
         Try
             ' A stored date is shown with its time part dropped. An unset date shows the current
             ' date and time instead.
-            txtNgayThang.Text = IIf(Me.mvarNgayThang <> #1/1/1900#, Me.mvarNgayThang.Date, Date.Now)
+            txtNgayThang.Text = IIf(Me.mvarNgayThang <> BNH_MIN_DATE, Me.mvarNgayThang.Date, Date.Now)
             txtInHouse.Text = Me.mvarInHouse
             txtGuest.Text = Me.mvarGuest
             txtReservation.Text = Me.mvarReservation
@@ -275,7 +275,7 @@ Public Class BFOTracerMessage
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
                 mvarParentMe = IIf(myReader.IsDBNull(2), 0, myReader.GetValue(2))
-                mvarNgayThang = IIf(myReader.IsDBNull(3), #1/1/1900#, myReader.GetValue(3))
+                mvarNgayThang = IIf(myReader.IsDBNull(3), BNH_MIN_DATE, myReader.GetValue(3))
                 mvarIDFrom = IIf(myReader.IsDBNull(4), 0, myReader.GetValue(4))
                 mvarIDTo = IIf(myReader.IsDBNull(5), 0, myReader.GetValue(5))
                 mvarInHouse = IIf(myReader.IsDBNull(6), 0, myReader.GetValue(6))
@@ -286,11 +286,11 @@ Public Class BFOTracerMessage
                 mvarComment = IIf(myReader.IsDBNull(11), "", myReader.GetValue(11))
                 mvarStatus = IIf(myReader.IsDBNull(12), 0, myReader.GetValue(12))
                 mvarFlagType = IIf(myReader.IsDBNull(13), 0, myReader.GetValue(13))
-                mvarDateFrom = IIf(myReader.IsDBNull(14), #1/1/1900#, myReader.GetValue(14))
-                mvarDateTo = IIf(myReader.IsDBNull(15), #1/1/1900#, myReader.GetValue(15))
+                mvarDateFrom = IIf(myReader.IsDBNull(14), BNH_MIN_DATE, myReader.GetValue(14))
+                mvarDateTo = IIf(myReader.IsDBNull(15), BNH_MIN_DATE, myReader.GetValue(15))
                 mvarDepartment = IIf(myReader.IsDBNull(16), "", myReader.GetValue(16))
                 mvarNguoiGui = IIf(myReader.IsDBNull(17), "", myReader.GetValue(17))
-                mvarNgayNhan = IIf(myReader.IsDBNull(18), #1/1/1900#, myReader.GetValue(18))
+                mvarNgayNhan = IIf(myReader.IsDBNull(18), BNH_MIN_DATE, myReader.GetValue(18))
                 mvarNguoiNhan = IIf(myReader.IsDBNull(19), "", myReader.GetValue(19))
                 mvarGuestName = IIf(myReader.IsDBNull(20), "", myReader.GetValue(20))
                 mvarFistName = IIf(myReader.IsDBNull(21), "", myReader.GetValue(21))
@@ -316,7 +316,7 @@ Public Class BFOTracerMessage
                 mvarID = IIf(myReader.IsDBNull(0), 0, myReader.GetValue(0))
                 mvarParent = IIf(myReader.IsDBNull(1), 0, myReader.GetValue(1))
                 mvarParentMe = IIf(myReader.IsDBNull(2), 0, myReader.GetValue(2))
-                mvarNgayThang = IIf(myReader.IsDBNull(3), #1/1/1900#, myReader.GetValue(3))
+                mvarNgayThang = IIf(myReader.IsDBNull(3), BNH_MIN_DATE, myReader.GetValue(3))
                 mvarIDFrom = IIf(myReader.IsDBNull(4), 0, myReader.GetValue(4))
                 mvarIDTo = IIf(myReader.IsDBNull(5), 0, myReader.GetValue(5))
                 mvarInHouse = IIf(myReader.IsDBNull(6), 0, myReader.GetValue(6))
@@ -327,11 +327,11 @@ Public Class BFOTracerMessage
                 mvarComment = IIf(myReader.IsDBNull(11), "", myReader.GetValue(11))
                 mvarStatus = IIf(myReader.IsDBNull(12), 0, myReader.GetValue(12))
                 mvarFlagType = IIf(myReader.IsDBNull(13), 0, myReader.GetValue(13))
-                mvarDateFrom = IIf(myReader.IsDBNull(14), #1/1/1900#, myReader.GetValue(14))
-                mvarDateTo = IIf(myReader.IsDBNull(15), #1/1/1900#, myReader.GetValue(15))
+                mvarDateFrom = IIf(myReader.IsDBNull(14), BNH_MIN_DATE, myReader.GetValue(14))
+                mvarDateTo = IIf(myReader.IsDBNull(15), BNH_MIN_DATE, myReader.GetValue(15))
                 mvarDepartment = IIf(myReader.IsDBNull(16), "", myReader.GetValue(16))
                 mvarNguoiGui = IIf(myReader.IsDBNull(17), "", myReader.GetValue(17))
-                mvarNgayNhan = IIf(myReader.IsDBNull(18), #1/1/1900#, myReader.GetValue(18))
+                mvarNgayNhan = IIf(myReader.IsDBNull(18), BNH_MIN_DATE, myReader.GetValue(18))
                 mvarNguoiNhan = IIf(myReader.IsDBNull(19), "", myReader.GetValue(19))
 
                 mvarGuestName = IIf(myReader.IsDBNull(20), "", myReader.GetValue(20))
