@@ -636,7 +636,6 @@ Public Class BFOMessage
     End Function
     Public Function Copy(Optional ByVal IsAccess As Boolean = False, Optional ByVal IsSave As Boolean = False) As BFOMessage
         Try
-            Copy = New BFOMessage
             Copy = CType(Me.MemberwiseClone(), BFOMessage)
             ' ID is set to 0 so the Save below takes the insert path and gets a new key.
             Copy.ID = 0
@@ -659,7 +658,6 @@ Public Class BFOMessage
         If mvarID = 0 Then
             Return True
         End If
-        myDC = New SqlCommand
         myDC.CommandText = Me.TableName & "_Delete"
         myDC.Connection = DBWork
         myDC.CommandType = CommandType.StoredProcedure
@@ -679,7 +677,6 @@ Public Class BFOMessage
         If mvarID = 0 Then
             Return True
         End If
-        myDC = New OleDbCommand
         myDC.CommandText = Me.TableName & "_Delete"
         myDC.Connection = ACCWork
         myDC.CommandType = CommandType.StoredProcedure
@@ -699,7 +696,6 @@ Public Class BFOMessage
         If mvarID = 0 Then
             Return True
         End If
-        myDC = New SqlCommand
         ' This removes every row whose parent matches mvarParrent, not just this record.
         myDC.CommandText = Me.TableName & "_Delete_ByParent"
         myDC.Connection = DBWork
@@ -722,7 +718,6 @@ Public Class BFOMessage
         If mvarID = 0 Then
             Return True
         End If
-        myDC = New OleDbCommand
         myDC.CommandText = Me.TableName & "_Delete_ByParent"
         myDC.Connection = ACCWork
         myDC.CommandType = CommandType.StoredProcedure

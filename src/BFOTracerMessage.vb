@@ -402,7 +402,6 @@ Public Class BFOTracerMessage
 #Region "Virtual function"
     Public Overrides Function Save() As Boolean
         Dim oCmd As SqlClient.SqlCommand
-        Dim nvarCommand As String
         oCmd = New SqlClient.SqlCommand
         '-----------------------------------------
         ' Check to see if object is New or Existing record
@@ -453,7 +452,6 @@ Public Class BFOTracerMessage
     End Function
     Public Overrides Function Save(ByRef IsAccess As Boolean) As Boolean
         Dim oCmd As System.Data.OleDb.OleDbCommand
-        Dim nvarCommand As String
         oCmd = New System.Data.OleDb.OleDbCommand
         '-----------------------------------------
         ' Check to see if Me.object is New or Existing record
@@ -646,9 +644,6 @@ Public Class BFOTracerMessage
     '-----------------------------------------
     Public Function Copy(Optional ByVal IsAccess As Boolean = False, Optional ByVal IsSave As Boolean = False) As BFOTracerMessage
         Try
-            ' This instance is replaced on the next line, yet its constructor still raises the
-            ' shared count by one.
-            Copy = New BFOTracerMessage
             Copy = CType(Me.MemberwiseClone(), BFOTracerMessage)
             Copy.ID = 0
             If IsSave Then
@@ -674,9 +669,7 @@ Public Class BFOTracerMessage
     ''' </summary>
     Public Overrides Function Delete() As Boolean
         Dim oCmd As New SqlClient.SqlCommand
-        Dim strCommand As String
         If mvarID = 0 Then Delete = True : Exit Function
-        oCmd = New SqlClient.SqlCommand
         oCmd.CommandText = Me.TableName + "_Delete"
         oCmd.Connection = Me.DBWork
         oCmd.CommandType = CommandType.StoredProcedure
@@ -696,9 +689,7 @@ Public Class BFOTracerMessage
     ''' </summary>
     Public Overrides Function Delete(ByRef IsAccess As Boolean) As Boolean
         Dim oCmd As New System.Data.OleDb.OleDbCommand
-        Dim strCommand As String
         If mvarID = 0 Then Delete = True : Exit Function
-        oCmd = New System.Data.OleDb.OleDbCommand
         oCmd.CommandText = Me.TableName + "_Delete"
         oCmd.Connection = Me.ACCWork
         oCmd.CommandType = CommandType.StoredProcedure
@@ -723,9 +714,7 @@ Public Class BFOTracerMessage
     ''' </summary>
     Public Function DeleteByParent() As Boolean
         Dim oCmd As New SqlClient.SqlCommand
-        Dim strCommand As String
         If mvarID = 0 Then Return True
-        oCmd = New SqlClient.SqlCommand
         oCmd.CommandText = Me.TableName + "_Delete_ByParent"
         oCmd.Connection = Me.DBWork
         oCmd.CommandType = CommandType.StoredProcedure
@@ -743,7 +732,6 @@ Public Class BFOTracerMessage
     Public Function DeleteByParent(ByRef IsAccess As Boolean) As Boolean
         Dim oCmd As New System.Data.OleDb.OleDbCommand
         If mvarID = 0 Then Return True
-        oCmd = New System.Data.OleDb.OleDbCommand
         oCmd.CommandText = Me.TableName + "_Delete_ByParent"
         oCmd.Connection = Me.ACCWork
         oCmd.CommandType = CommandType.StoredProcedure
