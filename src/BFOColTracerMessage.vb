@@ -543,7 +543,7 @@ Public Class BFOColTracerMessage
                 ' Keys in one SortedList must be mutually comparable. A key of a type that
                 ' cannot compare with the stored keys makes the lookup throw; the error is
                 ' shown and the result stays Nothing.
-                Item = CType(mCol.Item(vntIndexKey), BFOTracerMessage)
+                Item = mCol.Item(vntIndexKey)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
             End Try
@@ -556,7 +556,7 @@ Public Class BFOColTracerMessage
                 ' entry stored under that key. For objects added with Add(mObj) the key is the
                 ' insertion count, so key and position agree only until something is removed.
                 ' A missing key gives Nothing.
-                Item = CType(mCol.Item(nPos), BFOTracerMessage)
+                Item = mCol.Item(nPos)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
             End Try

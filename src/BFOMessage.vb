@@ -636,7 +636,7 @@ Public Class BFOMessage
     End Function
     Public Function Copy(Optional ByVal IsAccess As Boolean = False, Optional ByVal IsSave As Boolean = False) As BFOMessage
         Try
-            Copy = CType(Me.MemberwiseClone(), BFOMessage)
+            Copy = Me.MemberwiseClone()
             ' ID is set to 0 so the Save below takes the insert path and gets a new key.
             Copy.ID = 0
             If IsSave Then

@@ -539,7 +539,7 @@ Public Class BFOTracerMessage
             Dim myLv As ListView
             Dim myItem As ListViewItem
             If TypeOf Lv Is ListView Then
-                myLv = CType(Lv, ListView)
+                myLv = Lv
                 ' The item's own text is SubItems(0), and the loop adds one subitem per column.
                 ' For example, 6 columns give SubItems(0) to SubItems(6), so indexes 1 to 5 below
                 ' exist.
@@ -550,7 +550,7 @@ Public Class BFOTracerMessage
             Else
                 ' An item passed in directly must already belong to a ListView and have enough
                 ' subitems for that view's column count.
-                myItem = CType(Lv, ListViewItem)
+                myItem = Lv
             End If
             With myItem
                 ' Tag holds this object so the caller can get the record back from a selected row.
@@ -597,12 +597,12 @@ Public Class BFOTracerMessage
             Dim myLv As ListView
             Dim myItem As ListViewItem
             If TypeOf Lv Is ListView Then
-                myLv = CType(Lv, ListView)
+                myLv = Lv
                 ' nPos must be a valid index. The existing item is overwritten in place, so it
                 ' must already have enough subitems.
                 myItem = myLv.Items(nPos)
             Else
-                myItem = CType(Lv, ListViewItem)
+                myItem = Lv
             End If
             With myItem
                 .Tag = Me
@@ -644,7 +644,7 @@ Public Class BFOTracerMessage
     '-----------------------------------------
     Public Function Copy(Optional ByVal IsAccess As Boolean = False, Optional ByVal IsSave As Boolean = False) As BFOTracerMessage
         Try
-            Copy = CType(Me.MemberwiseClone(), BFOTracerMessage)
+            Copy = Me.MemberwiseClone()
             Copy.ID = 0
             If IsSave Then
                 If IsAccess = False Then
