@@ -139,7 +139,6 @@ Public Class BFOColMessage
         Try
             Dim Comm As New SqlCommand
             Dim Reader As SqlDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
@@ -147,8 +146,7 @@ Public Class BFOColMessage
 
             ' The procedure name is built from TableName. With the default constructor this calls
             ' DATA_FOMessage_Load_All.
-            SQLStr = TableName + "_Load_All"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_All"
             Comm.Connection = Me.DBWork
             Comm.CommandType = CommandType.StoredProcedure
             ' ExecuteReader needs DBWork to be open already. A closed connection throws, and the
@@ -184,14 +182,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New OleDb.OleDbCommand
             Dim Reader As OleDb.OleDbDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_All"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_All"
             Comm.Connection = Me.ACCWork
             Comm.CommandType = CommandType.StoredProcedure
             Reader = Comm.ExecuteReader()
@@ -219,14 +215,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New SqlCommand
             Dim Reader As SqlDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_ByNgayThang"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_ByNgayThang"
             Comm.Connection = Me.DBWork
             Comm.Parameters.AddWithValue("@mvarNgayDau", NgayDau)
             Comm.Parameters.AddWithValue("@mvarNgayCuoi", NgayCuoi)
@@ -254,14 +248,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New SqlCommand
             Dim Reader As SqlDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_ByParent"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_ByParent"
             Comm.Connection = Me.DBWork
             Comm.Parameters.AddWithValue("@mvarParent", Parent)
             Comm.CommandType = CommandType.StoredProcedure
@@ -288,14 +280,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New SqlCommand
             Dim Reader As SqlDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_ByStatus"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_ByStatus"
             Comm.Connection = Me.DBWork
             Comm.Parameters.AddWithValue("@mvarStatus", Status)
             Comm.CommandType = CommandType.StoredProcedure
@@ -322,14 +312,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New SqlCommand
             Dim Reader As SqlDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_ByFlagType"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_ByFlagType"
             Comm.Connection = Me.DBWork
             Comm.Parameters.AddWithValue("@mvarFlagType", FlagType)
             Comm.CommandType = CommandType.StoredProcedure
@@ -356,14 +344,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New SqlCommand
             Dim Reader As SqlDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_ByInHouse"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_ByInHouse"
             Comm.Connection = Me.DBWork
             Comm.Parameters.AddWithValue("@mvarInHouse", InHouse)
             Comm.CommandType = CommandType.StoredProcedure
@@ -392,14 +378,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New OleDb.OleDbCommand
             Dim Reader As OleDb.OleDbDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_ByInHouse"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_ByInHouse"
             Comm.Connection = Me.ACCWork
             ' OleDb binds parameters by the order they are added, not by name. The Add calls must
             ' follow the order the Access query declares its parameters.
@@ -428,14 +412,12 @@ Public Class BFOColMessage
         Try
             Dim Comm As New OleDb.OleDbCommand
             Dim Reader As OleDb.OleDbDataReader
-            Dim SQLStr As String
             Dim Value As Object
             Dim mObj As BFOMessage
             Dim listobj As ArrayList
             Dim values As Object()
 
-            SQLStr = TableName + "_Load_ByNgayThang"
-            Comm.CommandText = SQLStr
+            Comm.CommandText = TableName + "_Load_ByNgayThang"
             Comm.Connection = Me.ACCWork
             ' NgayDau must be added before NgayCuoi for the reason given above.
             Comm.Parameters.AddWithValue("@mvarNgayDau", NgayDau)

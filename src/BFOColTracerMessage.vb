@@ -214,14 +214,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_All"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_All"
             cm.Connection = DBWork
             cm.CommandType = CommandType.StoredProcedure
             dtR = cm.ExecuteReader()
@@ -262,14 +260,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New OleDb.OleDbCommand
         Dim dtR As OleDb.OleDbDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_All"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_All"
             cm.Connection = ACCWork
             cm.CommandType = CommandType.StoredProcedure
             dtR = cm.ExecuteReader()
@@ -320,14 +316,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByParent"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByParent"
             cm.Connection = DBWork
             cm.Parameters.AddWithValue("@mvarParent", Parent)
             cm.CommandType = CommandType.StoredProcedure
@@ -362,14 +356,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New OleDb.OleDbCommand
         Dim dtR As OleDb.OleDbDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByParent"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByParent"
             cm.Connection = ACCWork
             cm.Parameters.AddWithValue("@mvarParent", Parent)
             cm.CommandType = CommandType.StoredProcedure
@@ -403,14 +395,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByNgayThang"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByNgayThang"
             cm.Connection = DBWork
             cm.Parameters.AddWithValue("@mvarNgayDau", NgayDau)
             cm.Parameters.AddWithValue("@mvarNgayCuoi", NgayCuoi)
@@ -446,14 +436,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New OleDb.OleDbCommand
         Dim dtR As OleDb.OleDbDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByNgayThang"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByNgayThang"
             cm.Connection = ACCWork
             cm.Parameters.AddWithValue("@mvarNgayDau", NgayDau)
             cm.Parameters.AddWithValue("@mvarNgayCuoi", NgayCuoi)
@@ -708,14 +696,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByInHouse"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByInHouse"
             cm.Connection = DBWork
             cm.Parameters.AddWithValue("@mvarInHouse", InHouse)
             cm.CommandType = CommandType.StoredProcedure
@@ -747,14 +733,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByGuest"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByGuest"
             cm.Connection = DBWork
             cm.Parameters.AddWithValue("@mvarGuest", Guest)
             cm.CommandType = CommandType.StoredProcedure
@@ -786,14 +770,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByReservation"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByReservation"
             cm.Connection = DBWork
             cm.Parameters.AddWithValue("@mvarReservation", Reservation)
             cm.CommandType = CommandType.StoredProcedure
@@ -826,14 +808,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByStatus"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByStatus"
             cm.Connection = DBWork
             ' The enum value is passed as is, and SqlParameter infers the SQL type from the
             ' enum's underlying type.
@@ -867,14 +847,12 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
         Dim mObj As BFOTracerMessage
         Try
-            strSQL = TableName & "_Load_ByFlagType"
-            cm.CommandText = strSQL
+            cm.CommandText = TableName & "_Load_ByFlagType"
             cm.Connection = DBWork
             cm.Parameters.AddWithValue("@mvarFlagType", FlagType)
             cm.CommandType = CommandType.StoredProcedure
@@ -904,7 +882,6 @@ Public Class BFOColTracerMessage
         '--------------------------------------------
         Dim cm As New SqlClient.SqlCommand
         Dim dtR As SqlDataReader
-        Dim strSQL As String
         Dim dataRow As Object
         Dim row As Object()
         Dim rows As ArrayList
@@ -912,8 +889,7 @@ Public Class BFOColTracerMessage
         Try
             ' The procedure name is fixed here rather than built from TableName, so a table
             ' name given to New(Table) does not change which procedure runs.
-            strSQL = "DATA_FOTracerMessage_Load_ByFlagType_InHouse"
-            cm.CommandText = strSQL
+            cm.CommandText = "DATA_FOTracerMessage_Load_ByFlagType_InHouse"
             cm.Connection = DBWork
             cm.Parameters.AddWithValue("@mvarFlagType", FlagType)
             cm.Parameters.AddWithValue("@mvarInHouse", nIDInHouse)

@@ -337,9 +337,7 @@ Public Class BFOMessage
         Dim myDC As New SqlCommand
         Try
             Dim myReader As SqlDataReader
-            Dim strSQL As String
-            strSQL = Me.TableName & "_Load"
-            myDC.CommandText = strSQL
+            myDC.CommandText = Me.TableName & "_Load"
             myDC.Connection = DBWork
             ' Set ID before calling. Load does not check whether a row came back.
             myDC.Parameters.AddWithValue("@mvarID", mvarID)
@@ -357,10 +355,8 @@ Public Class BFOMessage
     Public Overrides Function Load(ByRef IsAccess As Boolean) As Boolean
         Dim myDC As New OleDbCommand
         Dim myReader As OleDbDataReader
-        Dim strSQL As String
         Try
-            strSQL = Me.TableName & "_Load"
-            myDC.CommandText = strSQL
+            myDC.CommandText = Me.TableName & "_Load"
             myDC.Connection = ACCWork
             myDC.Parameters.AddWithValue("@mvarID", mvarID)
             myDC.CommandType = CommandType.StoredProcedure

@@ -351,10 +351,8 @@ Public Class BFOTracerMessage
     Public Overrides Function Load() As Boolean
         Dim oCmd As New SqlClient.SqlCommand
         Dim myReader As SqlClient.SqlDataReader
-        Dim nvarCommand As String
         Try
-            nvarCommand = Me.TableName + "_Load"
-            oCmd.CommandText = nvarCommand
+            oCmd.CommandText = Me.TableName + "_Load"
             ' ExecuteReader needs Me.DBWork to be open already; nothing here opens or closes it.
             oCmd.Connection = Me.DBWork
             oCmd.Parameters.AddWithValue("@mvarID", mvarID)
@@ -378,10 +376,8 @@ Public Class BFOTracerMessage
     Public Overrides Function Load(ByRef IsAccess As Boolean) As Boolean
         Dim oCmd As New System.Data.OleDb.OleDbCommand
         Dim myReader As System.Data.OleDb.OleDbDataReader
-        Dim nvarCommand As String
         Try
-            nvarCommand = Me.TableName + "_Load"
-            oCmd.CommandText = nvarCommand
+            oCmd.CommandText = Me.TableName + "_Load"
             oCmd.Connection = Me.ACCWork
             oCmd.Parameters.AddWithValue("@mvarID", mvarID)
             oCmd.CommandType = CommandType.StoredProcedure
