@@ -114,7 +114,7 @@ Public Class BFOColTracerMessage
         '-----------------------------------------
         Try
             mObj = New BFOTracerMessage
-            'Setup IDatabase for object
+            'Setup the connection for object
             mObj.ACCWork = Me.ACCWork
             mObj.TableName = Me.TableName
             mObj.DataIOMethod = Me.DataIOMethod
@@ -163,7 +163,7 @@ Public Class BFOColTracerMessage
         '-----------------------------------------
         Try
             mObj = New BFOTracerMessage
-            'Setup IDatabase for object
+            'Setup the connection for object
             mObj.DBWork = Me.DBWork
             mObj.TableName = Me.TableName
             mObj.DataIOMethod = Me.DataIOMethod
@@ -389,7 +389,7 @@ Public Class BFOColTracerMessage
 #End Region
 
 
-#Region "Load By DateImport"
+#Region "Load By NgayThang"
     Public Overloads Function LoadByNgayThang(ByRef NgayDau As Date, _
         ByRef NgayCuoi As Date) As Boolean
         '--------------------------------------------
@@ -521,12 +521,6 @@ Public Class BFOColTracerMessage
 #Region "Get Item of Collection"
     Default Public ReadOnly Property Item(ByVal vntIndexKey As Object) As BFOTracerMessage
         Get
-            'used when referencing an element in the collection
-            'vntIndexKey contains either the Index or Key of Collection, 
-            'to use vntIndexKey as number
-            'syntax Set foo = x.vItem(0)
-            'or to use vntIndexKey as a string
-            'syntax Set foo = x.clsColEmployee('blah)
             Try
                 ' Keys in one SortedList must be mutually comparable. A key of a type that
                 ' cannot compare with the stored keys makes the lookup throw; the error is
@@ -541,8 +535,8 @@ Public Class BFOColTracerMessage
         Get
             Try
                 ' SortedList's indexer looks up by key, not by position, so nPos finds the
-                ' entry stored under that key. For objects added with Add(mObj) the key is the
-                ' insertion count, so key and position agree only until something is removed.
+                ' entry stored under that key. For objects added with Add(mObj) the key follows the
+                ' last key, so key and position agree only until something is removed.
                 ' A missing key gives Nothing.
                 Item = mCol.Item(nPos)
             Catch ex As Exception
@@ -558,10 +552,10 @@ Public Class BFOColTracerMessage
         End Get
     End Property
 
-#Region "Iinterface Imp"
+#Region "Interface Implementation"
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-        ' Enumerates the values in ascending key order, which for Count-keyed objects is the
-        ' load order.
+        ' Enumerates the values in ascending key order, which for objects added with Add(mObj)
+        ' is the load order.
         GetEnumerator = mCol.Values.GetEnumerator
     End Function
 #End Region
@@ -607,20 +601,20 @@ Public Class BFOColTracerMessage
         '------------------------------------
         If Lv IsNot Nothing Then Lv.ListViewItemSorter = Nothing
         Dim j As Integer
-        Dim mvarItem As Windows.Forms.ListViewItem
+        Dim LvItem As Windows.Forms.ListViewItem
         Dim mObj As BFOTracerMessage
         If AddItem Then
-            mvarItem = New Windows.Forms.ListViewItem
-            mvarItem.Text = "Add New..."
+            LvItem = New Windows.Forms.ListViewItem
+            LvItem.Text = "Add New..."
             ' The tag tells the placeholder row apart from data rows.
-            mvarItem.Tag = ADD_NEW_ITEM
-            Lv.Items.Add(mvarItem)
+            LvItem.Tag = ADD_NEW_ITEM
+            Lv.Items.Add(LvItem)
             'Now add the subitems
             For j = 1 To Lv.Columns.Count
-                mvarItem.SubItems.Add("")
+                LvItem.SubItems.Add("")
             Next
             ' bold text
-            mvarItem.Font = New System.Drawing.Font(mvarItem.Font, mvarItem.Font.Style Or Drawing.FontStyle.Bold)
+            LvItem.Font = New System.Drawing.Font(LvItem.Font, LvItem.Font.Style Or Drawing.FontStyle.Bold)
         End If
         For Each mObj In mCol.Values
             mObj.ShowToListView(Lv)

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports BLData60
 '----------------------------------------------------------------------------------------------------------------------------
-'*** Class Name     :   BFO Table Message
+'*** Class Name     :   BFOTracerMessage
 '*** Description    :   Processing with database table
 '----------------------------------------------------------------------------------------------------------------------------
 Public Class BFOTracerMessage
